@@ -49,23 +49,15 @@ Public Class FrmPartenaires
     'Enregistrement des lignes qui portent un rapport
     Private Shared Sub SaveGrid(ByVal oForm As SAPbouiCOM.Form)
         Dim dt As SAPbouiCOM.DataTable = oForm.DataSources.DataTables.Item("IXV_DT")
-        Dim ut As SAPbobsCOM.UserTable
 
         For i As Integer = 0 To dt.Rows.Count - 1
             If dt.GetValue("StdReport", i) & dt.GetValue("RDRReport", i) & dt.GetValue("DLNReport", i) = "" Then Continue For
 
-            ut = SBOcomp.UserTables.Item(Table)
-            Dim known As Boolean = ut.GetByKey(dt.GetValue("Code", i))
-            If Not known Then
-                ut.Code = frmParamImprType.NextCode(Table)
-                ut.Name = ut.Code
-            End If
-            ut.UserFields.Fields.Item("U_Type").Value = dt.GetValue("Type", i)
-            ut.UserFields.Fields.Item("U_CardCode").Value = CardCode(oForm)
+            Dim values As New Hashtable From {{"U_Type", dt.GetValue("Type", i)}, {"U_CardCode", CardCode(oForm)}}
             For Each col As String In Reports
-                ut.UserFields.Fields.Item("U_" & col).Value = dt.GetValue(col, i)
+                values("U_" & col) = dt.GetValue(col, i)
             Next
-            If If(known, ut.Update, ut.Add) <> 0 Then SBOapp.SetStatusBarMessage(AppName & " : " & SBOcomp.GetLastErrorDescription, SAPbouiCOM.BoMessageTime.bmt_Medium)
+            frmParamImprType.SaveLine(Table, dt.GetValue("Code", i), Nothing, values)
         Next
 
         LoadGrid(oForm)

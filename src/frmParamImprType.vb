@@ -33,28 +33,39 @@ Public Class frmParamImprType
 
         Dim oForm As SAPbouiCOM.Form = SBOforms.Item(pFormUID)
         Dim dt As SAPbouiCOM.DataTable = oForm.DataSources.DataTables.Item("DT")
-        Dim ut As SAPbobsCOM.UserTable
 
         For i As Integer = 0 To dt.Rows.Count - 1
             If dt.GetValue("Name", i) = "" Then Continue For 'Ligne sans nom : non enregistrée
 
-            ut = SBOcomp.UserTables.Item(Table)
-            Dim known As Boolean = ut.GetByKey(dt.GetValue("Code", i))
-            If Not known Then ut.Code = NextCode(Table)
-            ut.Name = dt.GetValue("Name", i)
+            Dim values As New Hashtable
             For Each col As String In {"Type", "Caract", "UsePartReport", "StdReport", "RDRReport", "DLNReport"}
-                ut.UserFields.Fields.Item("U_" & col).Value = dt.GetValue(col, i)
+                values("U_" & col) = dt.GetValue(col, i)
             Next
-            If If(known, ut.Update, ut.Add) <> 0 Then SBOapp.SetStatusBarMessage(AppName & " : " & SBOcomp.GetLastErrorDescription, SAPbouiCOM.BoMessageTime.bmt_Medium)
+            SaveLine(Table, dt.GetValue("Code", i), dt.GetValue("Name", i), values)
         Next
 
         LoadGrid(oForm)
     End Sub
 
     ''' <summary>
+    ''' Enregistre une ligne d'une table utilisateur : mise à jour de son code, sinon ajout sous un nouveau code (nom par défaut : le code)
+    ''' </summary>
+    Friend Shared Sub SaveLine(ByVal pTable As String, ByVal pCode As String, ByVal pName As String, ByVal pValues As Hashtable)
+        Dim ut As SAPbobsCOM.UserTable = SBOcomp.UserTables.Item(pTable)
+        Dim known As Boolean = ut.GetByKey(pCode)
+
+        If Not known Then ut.Code = NextCode(pTable)
+        ut.Name = If(pName, ut.Code)
+        For Each v As DictionaryEntry In pValues
+            ut.UserFields.Fields.Item(v.Key).Value = v.Value
+        Next
+        If If(known, ut.Update, ut.Add) <> 0 Then SBOapp.SetStatusBarMessage(AppName & " : " & SBOcomp.GetLastErrorDescription, SAPbouiCOM.BoMessageTime.bmt_Medium)
+    End Sub
+
+    ''' <summary>
     ''' Code suivant le plus grand code numérique d'une table utilisateur
     ''' </summary>
-    Friend Shared Function NextCode(ByVal pTable As String) As String
+    Private Shared Function NextCode(ByVal pTable As String) As String
         Dim rs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Dim n As Integer = 0
 

@@ -48,7 +48,7 @@ Namespace IXVINOR_CrystalInterface
 
         Interface ICrystalReport
             ReadOnly Property Params As List(Of String)
-            Property ParamValue(ByVal pName As String) As Object
+            WriteOnly Property ParamValue(ByVal pName As String) As Object
             Sub setTrustedLogon(ByVal pServer As String, ByVal pDatabase As String, ByVal pTrusted As Boolean)
             Sub setLogon(ByVal pServer As String, ByVal pDatabase As String, ByVal pLogin As String, ByVal pPassword As String)
             Sub Preview()
@@ -81,10 +81,7 @@ Namespace IXVINOR_CrystalTools
 
         Public ReadOnly Property Params As New List(Of String) Implements IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport.Params
 
-        Public Property ParamValue(ByVal pName As String) As Object Implements IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport.ParamValue
-            Get
-                Return Values(pName)
-            End Get
+        Public WriteOnly Property ParamValue(ByVal pName As String) As Object Implements IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport.ParamValue
             Set(ByVal value As Object)
                 Values(pName) = value
             End Set

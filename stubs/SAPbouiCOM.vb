@@ -28,7 +28,7 @@ Namespace SAPbouiCOM
     End Class
 
     Public Class ItemEvent
-        Public FormUID, FormTypeEx, ItemUID As String
+        Public FormTypeEx, ItemUID As String
         Public EventType As BoEventTypes
         Public BeforeAction As Boolean
     End Class
@@ -109,7 +109,7 @@ Namespace SAPbouiCOM
         Friend Sub RaiseItemEvent(ByVal pForm As Form, ByVal pType As BoEventTypes, ByVal pItemUID As String)
             For Each before As Boolean In {True, False}
                 Dim bubble As Boolean = True
-                RaiseEvent ItemEvent(pForm.UniqueID, New ItemEvent With {.FormUID = pForm.UniqueID, .FormTypeEx = pForm.TypeEx, .ItemUID = pItemUID, .EventType = pType, .BeforeAction = before}, bubble)
+                RaiseEvent ItemEvent(pForm.UniqueID, New ItemEvent With {.FormTypeEx = pForm.TypeEx, .ItemUID = pItemUID, .EventType = pType, .BeforeAction = before}, bubble)
                 If Not bubble Then Exit Sub
             Next
         End Sub
@@ -156,6 +156,7 @@ Namespace SAPbouiCOM
 
         Public ReadOnly Property ActiveForm As Form
             Get
+                If Count = 0 Then Throw New Exception("aucun formulaire ouvert")
                 Return Me(Count - 1)
             End Get
         End Property

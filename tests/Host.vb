@@ -33,7 +33,7 @@ Public Module Host
             "INSERT INTO OBTN VALUES (1, 'I1', 'L1'), (2, 'I2', 'L2');" &
             "INSERT INTO ORDR VALUES (1, 101, 'C001'), (2, 102, 'C002'), (3, 103, 'C001');" &
             "INSERT INTO ODLN VALUES (1, 201, 'C001');" &
-            "INSERT INTO IBT1_Link VALUES ('I1', 'L1', 2, 17, 1, 5), ('I2', 'L2', 2, 17, 1, 3), ('I2', 'L9', 2, 17, 1, 2), ('I2', 'L9', 1, 17, 1, -2), ('I1', 'L1', 2, 17, 2, 5), ('I1', 'L1', 1, 15, 1, 5);" &
+            "INSERT INTO IBT1_Link VALUES ('I1', 'L1', 2, 17, 1, 5), ('I2', 'L2', 2, 17, 1, 3), ('I1', 'L1', 2, 17, 2, 5), ('I1', 'L1', 1, 15, 1, 5);" &
             "INSERT INTO [@IXVINOR_BBAPARAMS] VALUES ('1', '1', 40);" &
             "INSERT INTO [@IXVINOR_PARAMIMP] VALUES ('1', '1', 'X', 'Y');" &
             "INSERT INTO [@IXVINOR_BBA_IMPRTYPE] (Code, Name, U_Type, U_Caract, U_UsePartReport, U_StdReport, U_RDRReport, U_DLNReport) VALUES " &

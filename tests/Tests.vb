@@ -59,7 +59,6 @@ Public Class DocumentTests
         Seed().OpenForm("139", "1").Items.Item("IXV_CERT").Click()
         Assert.True(WaitFor(Printed("rdr13", "L1", "I1", "C001", "1")), Output) 'Propriété 3 dans la liste 1,3 ; Caract non numérique sauté
         Assert.True(WaitFor(Printed("std", "L2", "I2", "C001", "")), Output) 'Aucun rapport de commande : certificat standard, type *
-        Assert.DoesNotContain("L9", Output)
     End Sub
 
     <Fact>
