@@ -610,6 +610,7 @@ Public Class ImpressionAnalyse
         Dim fNomTbl As String = String.Empty
         Dim fNbLigne As Integer = 0
         Dim CurrentDateTime As Date = Now
+        Dim Report As IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport = Nothing
 
         Try
             Dim rs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -624,7 +625,7 @@ Public Class ImpressionAnalyse
                 FichierRpt = AppPath & "\Init.rpt"
             End If
 
-            Dim Report As IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport = CrystalLibTools.loadreport(FichierRpt)
+            Report = CrystalLibTools.loadreport(FichierRpt)
 
             If SBOcomp.UseTrusted Then
                 Report.setTrustedLogon(SBOcomp.Server, SBOcomp.CompanyDB, True)
@@ -658,10 +659,11 @@ Public Class ImpressionAnalyse
             Else
                 Report.ExportToFile(ExportFileName)
             End If
-            Report.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Exclamation, "Edition du certificat")
+        Finally
+            If Report IsNot Nothing Then Report.Dispose()
         End Try
 
     End Sub
