@@ -406,12 +406,12 @@ Public Class ImpressionAnalyse
     End Sub
 
     Public Shared Function CheckCardCode(ByVal cardCode As String) As Boolean
-        Dim rsat As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        Dim rs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
-        rsat.DoQuery("Select [@IXVINOR_PARAMIMP] .* from OCRD inner join [@IXVINOR_PARAMIMP] on code='1' where CardCode='" & Replace(cardCode, "'", "''") & "' and (len(cast(U_IXVINOR_Type1 as varchar))>0 or  isnull(U_Type1,'')='') ")
-        If Not rsat.EoF Then Return True
-        rsat.DoQuery("Select [@IXVINOR_PARAMIMP] .* from OCRD inner join [@IXVINOR_PARAMIMP] on code='1' where CardCode='" & Replace(cardCode, "'", "''") & "' and (len(cast(U_IXVINOR_Type2 as varchar))>0 or  isnull(U_Type2,'')='') ")
-        If Not rsat.EoF Then Return True
+        rs.DoQuery("Select [@IXVINOR_PARAMIMP] .* from OCRD inner join [@IXVINOR_PARAMIMP] on code='1' where CardCode='" & Replace(cardCode, "'", "''") & "' and (len(cast(U_IXVINOR_Type1 as varchar))>0 or  isnull(U_Type1,'')='') ")
+        If Not rs.EoF Then Return True
+        rs.DoQuery("Select [@IXVINOR_PARAMIMP] .* from OCRD inner join [@IXVINOR_PARAMIMP] on code='1' where CardCode='" & Replace(cardCode, "'", "''") & "' and (len(cast(U_IXVINOR_Type2 as varchar))>0 or  isnull(U_Type2,'')='') ")
+        If Not rs.EoF Then Return True
         Return False
     End Function
 
@@ -421,8 +421,8 @@ Public Class ImpressionAnalyse
             Dim rs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Dim rsr As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             Dim sql As String
-            Dim tmp As Boolean = True
-            Dim carre As String
+            Dim aucunCritere As Boolean = True
+            Dim caract As String
             Dim Nombre As Integer
 
             rsr.DoQuery("Select * from (" & VueImpression.Replace("@CardCode", Replace(pCardCode, "'", "''")) & ")V where Type='" & pType & "' ")
@@ -432,22 +432,22 @@ Public Class ImpressionAnalyse
                 'On test si cet item est éligible à ce type d'impression
                 'Si oui, on lui lance son type.
                 sql = "Select 1 from OITM where ItemCode ='" & IXVINOR_ClassLib.Objets.StrClean(pItemCode, False) & "' "
-                carre = rsr.Fields.Item("CARACT").Value.ToString
+                caract = rsr.Fields.Item("CARACT").Value.ToString
 
-                If carre <> "*" Then
-                    tmp = True
-                    For i As Integer = 0 To carre.Split(","c).Length - 1
-                        If Integer.TryParse(carre.Split(","c)(i), Nombre) Then
-                            If tmp Then
+                If caract <> "*" Then
+                    aucunCritere = True
+                    For i As Integer = 0 To caract.Split(","c).Length - 1
+                        If Integer.TryParse(caract.Split(","c)(i), Nombre) Then
+                            If aucunCritere Then
                                 sql &= " and ( "
-                                tmp = False
+                                aucunCritere = False
                             Else
                                 sql &= " or "
                             End If
                             sql &= " QryGroup" & Nombre.ToString() & "='Y' "
                         End If
                     Next
-                    If tmp Then
+                    If aucunCritere Then
                         sql &= " and 1=2"
                     Else
                         sql &= " )"
@@ -638,19 +638,19 @@ Public Class ImpressionAnalyse
 
             CurrentDateTime = Now
 
-            For Each admParam As String In Report.Params
+            For Each nomParam As String In Report.Params
 
-                Select Case admParam.ToUpper
+                Select Case nomParam.ToUpper
                     Case "BATCHNUM"
-                        If BatchNum IsNot Nothing Then Report.ParamValue(admParam) = BatchNum
+                        If BatchNum IsNot Nothing Then Report.ParamValue(nomParam) = BatchNum
                     Case "ITEMCODE"
-                        If ItemCode IsNot Nothing Then Report.ParamValue(admParam) = ItemCode
+                        If ItemCode IsNot Nothing Then Report.ParamValue(nomParam) = ItemCode
                     Case "CARDCODE"
-                        If CardCode IsNot Nothing Then Report.ParamValue(admParam) = CardCode
+                        If CardCode IsNot Nothing Then Report.ParamValue(nomParam) = CardCode
                     Case "NBCARITEM"
-                        Report.ParamValue(admParam) = fNbLigne
+                        Report.ParamValue(nomParam) = fNbLigne
                     Case "DOCENTRY"
-                        If DocEntry <> 0 Then Report.ParamValue(admParam) = DocEntry
+                        If DocEntry <> 0 Then Report.ParamValue(nomParam) = DocEntry
                 End Select
 
             Next
