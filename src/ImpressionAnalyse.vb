@@ -523,7 +523,7 @@ Public Class ImpressionAnalyse
                 If hshPrint Is Nothing Then
                     'Pas de rapport spécifique : impression du standard
 
-                    PrintStdCertif(CStr(bNum), pCardCode, iCode, , pExportFileName, pDontUseThread)
+                    PrintStdCertif(bNum, pCardCode, iCode, , pExportFileName, pDontUseThread)
                 Else
                     'Rapport spécifique
                     impAna = New ImpressionAnalyse(False)
@@ -554,7 +554,6 @@ Public Class ImpressionAnalyse
         Dim impAna As ImpressionAnalyse
         Dim th As Threading.Thread
         Dim Type As String = ""
-        Dim fichiertmp As String
 
         Try
             Dim rsLot As SAPbobsCOM.Recordset
@@ -573,12 +572,11 @@ Public Class ImpressionAnalyse
 
             'récupération du type d'impression
             Type = CStr(hshCertif("TYPE"))
-            fichiertmp = CStr(hshCertif("RPT"))
 
             impAna = New ImpressionAnalyse(False)
             impAna.ItemCode = pItemCode
             impAna.BatchNum = pBatchNum
-            impAna.FichierRpt = fichiertmp
+            impAna.FichierRpt = CStr(hshCertif("RPT"))
             impAna.CardCode = pCardCode
             impAna.ExportFileName = pExportFileName
             If pDontUseThread Then
