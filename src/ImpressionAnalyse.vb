@@ -81,7 +81,7 @@ Public Class ImpressionAnalyse
     Public Sub ItemEvents(ByVal pFormUID As String, ByRef pEvent As SAPbouiCOM.ItemEvent, ByRef pBubbleEvent As Boolean)
         Try
             Select Case pEvent.FormTypeEx
-                Case "140", "139" 'Demande d'achat, Commande
+                Case "140", "139" 'Livraison, Commande
                     frmDocument.Document_ItemEvent(pFormUID, pEvent, pBubbleEvent)
                 Case "65053"
                     frmDetailLot.DetailLot_ItemEvent(pFormUID, pEvent, pBubbleEvent)
