@@ -383,26 +383,26 @@ Public Class ImpressionAnalyse
     Public Sub InitMenu()
         Dim needToAdd As Boolean = False
 
-        Dim sSql As String = "<Application>"
-        sSql = sSql & "<Menus><action type=""add"">"
+        Dim sXml As String = "<Application>"
+        sXml = sXml & "<Menus><action type=""add"">"
 
         If Not SBOapp.Menus.Exists("IXVINOR_BBA_Definition") Then
-            sSql = sSql & "  <Menu Checked=""0"" Enabled=""1"" FatherUID=""43525"" String=""Bulletins d'Analyses"" Type=""2"" UniqueID=""IXVINOR_BBA_Definition""></Menu>"
+            sXml = sXml & "  <Menu Checked=""0"" Enabled=""1"" FatherUID=""43525"" String=""Bulletins d'Analyses"" Type=""2"" UniqueID=""IXVINOR_BBA_Definition""></Menu>"
             needToAdd = True
         End If
 
         If Not SBOapp.Menus.Exists("IXVINOR_BBA_PARAMIMP") Then
             needToAdd = True
-            sSql = sSql & "    <Menu Checked=""0"" Enabled=""1"" FatherUID=""IXVINOR_BBA_Definition"" String=""Paramètres d'impressions"" Type=""1"" UniqueID=""IXVINOR_BBA_PARAMIMP""></Menu>"
+            sXml = sXml & "    <Menu Checked=""0"" Enabled=""1"" FatherUID=""IXVINOR_BBA_Definition"" String=""Paramètres d'impressions"" Type=""1"" UniqueID=""IXVINOR_BBA_PARAMIMP""></Menu>"
         End If
 
 
 
 
-        sSql = sSql & "</action></Menus>"
-        sSql = sSql & "</Application>"
+        sXml = sXml & "</action></Menus>"
+        sXml = sXml & "</Application>"
 
-        If needToAdd Then SBOapp.LoadBatchActions(sSql)
+        If needToAdd Then SBOapp.LoadBatchActions(sXml)
     End Sub
 
     Public Shared Function CheckCardCode(ByVal cardCode As String) As Boolean
